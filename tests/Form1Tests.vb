@@ -1,40 +1,20 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>
-''' Drives the real Form1 against the controller stand-in. A WinForms timer answers the file
-''' dialog with FileToGive and closes message boxes, keeping their text in Messages.
-''' </summary>
+''' <summary>Drives the real Form1 against the controller stand-in.</summary>
 Public Class Form1Tests
     Implements IDisposable
 
     Private ReadOnly Stub As New ControllerStub.Controller(0)
     Private ReadOnly Form As New MpcipPointLoader.Form1
-    Private ReadOnly Answerer As New Timer With {.Interval = 100}
-    Private ReadOnly Messages As New List(Of String)
-    Private FileToGive As String
+    Private ReadOnly Dialogs As New DialogAnswerer
 
     Public Sub New()
-        AddHandler Answerer.Tick, AddressOf AnswerDialogs
-        Answerer.Start()
         Form.Show()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Answerer.Dispose()
+        Dialogs.Dispose()
         Form.Dispose()
-    End Sub
-
-    Private Sub AnswerDialogs(sender As Object, e As EventArgs)
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            Select Case f.GetType().Name
-                Case "MessageBoxForm"
-                    Messages.Add(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
-                    f.Close()
-                Case "DialogForm"
-                    f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileToGive
-                    f.Controls.OfType(Of Button).First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
-            End Select
-        Next
     End Sub
 
     Private Function Find(name As String) As Control
@@ -65,9 +45,9 @@ Public Class Form1Tests
 
     ''' <summary>Names a new .P2K file for the dialog, written with the lines if any are given.</summary>
     Private Function GiveFile(ParamArray lines As String()) As String
-        FileToGive = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString & ".P2K")
-        If lines.Length > 0 Then IO.File.WriteAllLines(FileToGive, lines, Text.Encoding.GetEncoding("shift_jis"))
-        Return FileToGive
+        Dialogs.FileToGive = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString & ".P2K")
+        If lines.Length > 0 Then IO.File.WriteAllLines(Dialogs.FileToGive, lines, Text.Encoding.GetEncoding("shift_jis"))
+        Return Dialogs.FileToGive
     End Function
 
     Private Shared Function SetpLines(first As Integer, count As Integer) As String()
@@ -98,7 +78,7 @@ Public Class Form1Tests
         Dim port = CType(unused.LocalEndpoint, Net.IPEndPoint).Port
         unused.Stop()
         Connect(port)
-        Assert.StartsWith("Error " & vbCrLf, Assert.Single(Messages))
+        Assert.StartsWith("Error " & vbCrLf, Assert.Single(Dialogs.Messages))
         Assert.False(Find("GroupBox1").Enabled OrElse Find("GroupBox2").Enabled)
         Assert.True(Find("Button1").Enabled)
     End Sub
@@ -108,7 +88,7 @@ Public Class Form1Tests
         Connect(Stub.Port)
         GiveFile(SetpLines(11, 7))
         Click("Button3")
-        Assert.StartsWith("Point Data Loaded", Assert.Single(Messages))
+        Assert.StartsWith("Point Data Loaded", Assert.Single(Dialogs.Messages))
         For Each n In Enumerable.Range(11, 7)
             Assert.Equal({n, -n, n * 1000, 7}, {0, 2, 4, 6}.Select(Function(v) StubWord(30000 + v, n)))
         Next
@@ -119,7 +99,7 @@ Public Class Form1Tests
         Connect(Stub.Port)
         GiveFile("SETP 1  1 1 1 1", "SETP 2  2 2 2 2", "SETP 5  5 5 5 5")
         Click("Button3")
-        Assert.EndsWith("は点番号が不連続なので読み込めません。" & vbCrLf, Assert.Single(Messages))
+        Assert.EndsWith("は点番号が不連続なので読み込めません。" & vbCrLf, Assert.Single(Dialogs.Messages))
         Assert.Equal(0, StubWord(8143))
     End Sub
 
@@ -133,6 +113,6 @@ Public Class Form1Tests
         Dim expected = String.Concat(SetpLines(1, 100).Select(Function(l, i) If(i >= 10 AndAlso i < 17, l, "SETP " & i + 1 & "  0 0 0 0") & vbCrLf))
         Assert.Equal(expected, IO.File.ReadAllText(saved, Text.Encoding.GetEncoding("shift_jis")))
         Assert.Equal(expected, Find("TextBox1").Text)
-        Assert.StartsWith("Point Data Saved", Messages.Last())
+        Assert.StartsWith("Point Data Saved", Dialogs.Messages.Last())
     End Sub
 End Class
