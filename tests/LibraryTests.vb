@@ -9,23 +9,6 @@ Public Class LibraryTests
         Link.dll_msgbox_enabled(False, res)
     End Sub
 
-    ''' <summary>A peer that answers every request with device error -7.</summary>
-    Private Shared Function FailingDevice() As Net.Sockets.NetworkStream
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim client As New Net.Sockets.TcpClient("127.0.0.1", CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
-        Dim peer = listener.AcceptTcpClient().GetStream()
-        Dim t As New Threading.Thread(
-            Sub()
-                Dim buf(255) As Byte, reply = Text.Encoding.ASCII.GetBytes("?E-7" & vbNullChar)
-                While peer.Read(buf, 0, buf.Length) > 0
-                    peer.Write(reply, 0, reply.Length)
-                End While
-            End Sub) With {.IsBackground = True}
-        t.Start()
-        Return client.GetStream()
-    End Function
-
     <Fact>
     Public Sub VersionsComeFromLibraryAndController()
         Dim dll = "", fw = "", ip = ""
@@ -44,7 +27,11 @@ Public Class LibraryTests
         Link.reset_awdt(Strm, res)
         Assert.InRange(watch.ElapsedMilliseconds, 300, 5000)
         Using dialogs As New DialogAnswerer
-            Link.set_stream_ID(Strm, "Robot A", res)
+            ' Reconnects register again: the 18th registration reuses the oldest slot.
+            For n = 1 To 17
+                Link.set_stream_ID(Strm, "Old " & n, res)
+            Next
+            Assert.Equal(1, Link.set_stream_ID(Strm, "Robot A", res))
             Link.dll_msgbox_enabled(True, res)
             Assert.Equal(ControllerStub.Controller.ErrorNumber, Link.b_on(Strm, 40, res))
             Assert.Equal("Robot A" & vbCrLf & "B_ON error" & vbCrLf & ControllerStub.Controller.ErrorNumber, Assert.Single(dialogs.Messages))
@@ -148,7 +135,7 @@ Public Class LibraryTests
 
     <Fact>
     Public Sub DeviceErrorReturnsItsNumberWithTheDocumentedValues()
-        Dim device = FailingDevice(), cnt = 5, dt = 5, word = 5, mem = 5, temp = 5.0, humi = 5.0, ver = "x", ans = "kept"
+        Dim device = New DevicePeer("?E-7" & vbNullChar).Connect(), cnt = 5, dt = 5, word = 5, mem = 5, temp = 5.0, humi = 5.0, ver = "x", ans = "kept"
         Assert.Equal(-7, Link.read_wdtc(device, cnt, res))
         Assert.Equal(-7, Link.b_sw(device, 1, dt, res))
         Assert.Equal(-7, Link.b_in(device, word, res))
@@ -160,6 +147,14 @@ Public Class LibraryTests
         Assert.Equal({-1, -1, 16, 0}, {cnt, dt, word, mem})
         Assert.Equal({999.0, 999.0}, {temp, humi})
         Assert.Equal({"", "kept"}, {ver, ans})
+    End Sub
+
+    <Fact>
+    Public Sub ReplySplitAcrossSegmentsIsReadWhole()
+        Dim device = New DevicePeer("BS12", "345" & vbNullChar).Connect(), first = 0, second = 0
+        Assert.Equal(1, Link.mbk_read(device, 1, Link.Size_Wrd, first, res))
+        Assert.Equal(1, Link.mbk_read(device, 1, Link.Size_Wrd, second, res))
+        Assert.Equal({12345, 12345}, {first, second})
     End Sub
 
     <Fact>

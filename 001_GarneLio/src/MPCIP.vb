@@ -5,7 +5,7 @@ Imports System.Net.Sockets
 Imports System.IO
 ''' <summary>
 ''' Client for one controller protocol over caller-owned NetworkStreams. Each device call writes one
-''' NUL-terminated ASCII request, does a single Read of the reply, decodes it, and then pauses for
+''' NUL-terminated ASCII request, reads the reply up to its NUL, decodes it, and then pauses for
 ''' Slp_Time milliseconds. A request is two letters followed by decimal arguments separated by
 ''' commas.
 ''' </summary>
@@ -48,14 +48,14 @@ Public Class MPCIP
             ' Requests with no argument are just the two letters and a NUL terminator.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BV" + vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ' Reply layout: byte 1 holds the status, and the text payload starts at byte 2 (Mid is
             ' 1-based, hence position 3). The payload runs up to the first NUL. Byte 0 is never
             ' examined.
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
-            ' If no NUL follows the payload, IndexOf gives -1 and Left throws. That lands in the
-            ' Catch and returns Exception_ret even though the device replied. The buffer starts
-            ' zero-filled, so a reply shorter than the buffer always leaves a NUL after it.
+            ' read_reply has read up to the NUL after the payload. A reply that fills the buffer
+            ' or ends without one throws there, which lands in the Catch and returns
+            ' Exception_ret.
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             ' &H53 is ASCII "S". Any other status byte is treated as a device error, and the
             ' number at the start of the payload is its code.
@@ -94,7 +94,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BY" + vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -120,12 +120,12 @@ Public Class MPCIP
     Public Function set_stream_ID(ByVal Strm As NetworkStream, ByVal ID As String, ByRef res As Integer) As Integer
         '通信ID設定
         Static cnt As Integer = 0
-        ' Slots fill in call order and are never reused. Registering the same stream again takes a
-        ' new slot, and assoc_check returns the ID of the first match. The Static counter is kept
-        ' per instance.
+        ' Slots fill in call order, and after the 17th the oldest slot is reused. Registering the
+        ' same stream again takes a new slot, and assoc_check returns the ID of the first match.
+        ' The Static counter is kept per instance.
         strm_buff(cnt) = Strm
         strm_id(cnt) = ID
-        cnt += 1
+        cnt = (cnt + 1) Mod strm_buff.Length
         res = Success_ret
         set_stream_ID = Success_ret
     End Function
@@ -184,7 +184,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BQ" + vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -218,7 +218,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BU" + vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -253,7 +253,7 @@ Public Class MPCIP
             ' used by the other calls.
             Dim write_buf As Byte() = System.Text.Encoding.Default.GetBytes("Bc" & cmd & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             retstr = Mid(System.Text.Encoding.Default.GetString(read_buf), 3)
             retstr = Left(retstr, retstr.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -288,7 +288,7 @@ Public Class MPCIP
             ' Same exchange as mpc_cmd, but with the "Bz" request prefix.
             Dim write_buf As Byte() = System.Text.Encoding.Default.GetBytes("Bz" & cmd & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             retstr = Mid(System.Text.Encoding.Default.GetString(read_buf), 3)
             retstr = Left(retstr, retstr.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -325,7 +325,7 @@ Public Class MPCIP
             ' The value is sent in decimal, e.g. tm = 3000 goes out as "BM3" followed by NUL.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BM" & tm.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -356,7 +356,7 @@ Public Class MPCIP
             ' "BW5,100,2" followed by NUL.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BW" & dt.ToString & "," & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -386,7 +386,7 @@ Public Class MPCIP
             ' value comes back as decimal text.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BR" & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -421,7 +421,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("Bx" & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -452,7 +452,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("By" & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -483,7 +483,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BT" & dt.ToString & "," & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -512,7 +512,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BI" & adr.ToString & "," & siz.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -543,7 +543,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BN" & adr.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -571,7 +571,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BF" & adr.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then 'read ok?
@@ -599,7 +599,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BS" & adr.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -630,7 +630,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BJ" & bitn.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -658,7 +658,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BK" & bitn.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -686,7 +686,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BL" & dt.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -714,7 +714,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BA" & swn.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -748,7 +748,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BP" & swn.ToString & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -781,7 +781,7 @@ Public Class MPCIP
             ' The block read sends no argument, only the command letters and NUL.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BB" & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -818,7 +818,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BH" & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -861,7 +861,7 @@ Public Class MPCIP
             ' The ASCII encoder replaces every non-ASCII character in msg with "?" before sending.
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BD" & msg & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -894,7 +894,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BE" & val_str & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -923,7 +923,7 @@ Public Class MPCIP
         Try
             Dim write_buf As Byte() = System.Text.Encoding.ASCII.GetBytes("BC" & vbNullChar)
             Strm.Write(write_buf, 0, write_buf.Length)
-            Strm.Read(read_buf, 0, read_buf.Length)
+            read_reply(Strm, read_buf)
             ans_str = Mid(System.Text.Encoding.ASCII.GetString(read_buf), 3)
             ans_str = Left(ans_str, ans_str.IndexOf(vbNullChar))
             If read_buf(1) = &H53 Then
@@ -946,12 +946,22 @@ Public Class MPCIP
 
     Private Function assoc_check(ByVal Strm As NetworkStream) As String
         'Associated ID function
-        For i = 0 To 15
+        For i = 0 To 16
             If (Strm Is strm_buff(i)) Then
                 Return strm_id(i)
             End If
         Next
         Return ""
     End Function
+
+    Private Sub read_reply(ByVal Strm As NetworkStream, ByVal read_buf As Byte())
+        'Reads until a NUL follows the status byte, however many segments the reply comes in
+        Dim n As Integer = 0
+        Do
+            Dim got As Integer = Strm.Read(read_buf, n, read_buf.Length - n)
+            If got = 0 Then Throw New IOException("Reply ended without NUL")
+            n += got
+        Loop While n < 3 OrElse Array.IndexOf(read_buf, CByte(0), 2, n - 2) < 0
+    End Sub
 
 End Class
