@@ -1,9 +1,10 @@
 ''' <summary>
 ''' A device on a loopback port that answers every request with the given pieces, each written as
-''' a segment of its own.
+''' a segment of its own, and is Closed when the other end closes the link.
 ''' </summary>
 Public Class DevicePeer
     Public ReadOnly Port As Integer
+    Public ReadOnly Closed As New Threading.ManualResetEvent(False)
 
     Public Sub New(ParamArray pieces As String())
         Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
@@ -21,6 +22,7 @@ Public Class DevicePeer
                         peer.Write(bytes, 0, bytes.Length)
                     Next
                 End While
+                Closed.Set()
             End Sub) With {.IsBackground = True}
         t.Start()
     End Sub

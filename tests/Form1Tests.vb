@@ -84,6 +84,15 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ConnectFailingAfterTheLinkOpensClosesTheLink()
+        Dim device As New DevicePeer("?E-7" & vbNullChar)
+        Connect(device.Port)
+        Assert.Equal("Error " & vbCrLf & "set_mewnet_tmout (-7)", Assert.Single(Dialogs.Messages))
+        Assert.True(device.Closed.WaitOne(5000))
+        Assert.True(Find("Button1").Enabled)
+    End Sub
+
+    <Fact>
     Public Sub PloadWritesEveryPointIncludingTheLastPartBlock()
         Connect(Stub.Port)
         GiveFile(SetpLines(11, 7))

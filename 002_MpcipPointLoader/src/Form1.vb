@@ -28,7 +28,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Opens the TCP link, sets timeouts and shows the firmware and library versions. On any
-    ''' failure the groups stay disabled and the MPCIP error code is shown.
+    ''' failure the link is closed, the groups stay disabled and the MPCIP error code is shown.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Dim MpcipErr As Integer
@@ -69,6 +69,7 @@ Public Class Form1
             GroupBox2.Enabled = True
 
         Catch ex As Exception
+            TcpClientA.Close()
             MsgBox("Error " & vbCrLf & ex.Message & " (" & MpcipErr.ToString & ")")
         End Try
 
