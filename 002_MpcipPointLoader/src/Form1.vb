@@ -92,7 +92,6 @@ Public Class Form1
 
         Dim sw As New System.Diagnostics.Stopwatch
 
-        sw = New System.Diagnostics.Stopwatch
         SaveFileDialog1.Title = "点データ保存"
         SaveFileDialog1.FileName = PointDataName
         SaveFileDialog1.Filter = "P2K File|*.P2K"
@@ -183,7 +182,6 @@ Public Class Form1
 
         Dim sw As New System.Diagnostics.Stopwatch
 
-        sw = New System.Diagnostics.Stopwatch
         OpenFileDialog1.Title = "点データ読込"
         OpenFileDialog1.FileName = PointDataName
         OpenFileDialog1.Filter = "P2K File|*.P2K"
