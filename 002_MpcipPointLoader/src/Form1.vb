@@ -36,7 +36,7 @@ Public Class Form1
         Dim IP_Address As String
         Dim IP_Port As Integer
 
-        Dim MpcipVerFW As String = ""
+        Dim MpcipVer As String = ""
 
         MpcipErr = 0
         IP_Address = ComboBox1.Text
@@ -54,10 +54,10 @@ Public Class Form1
             If MPCIP.set_stream_timout(MyStreamA, 20000, 20000, MpcipErr) < 1 Then Throw New Exception("set_stream_timout")
             If MPCIP.set_stream_ID(MyStreamA, IP_Address, MpcipErr) < 1 Then Throw New Exception("set_stream_ID")
             If MPCIP.set_mewnet_tmout(MyStreamA, 2000, MpcipErr) < 1 Then Throw New Exception("set_mewnet_tmout")
-            If MPCIP.get_fw_ver(MyStreamA, MpcipVerFW, MpcipErr) < 1 Then Throw New Exception("get_fw_ver")
-            ToolStripStatusLabel2.Text = "MPC-IP FW Ver " + MpcipVerFW
-            If MPCIP.get_dll_ver(MpcipVerFW, MpcipErr) < 1 Then Throw New Exception("get_dll_ver")
-            ToolStripStatusLabel3.Text = "MPCIP DLL Ver " + MpcipVerFW
+            If MPCIP.get_fw_ver(MyStreamA, MpcipVer, MpcipErr) < 1 Then Throw New Exception("get_fw_ver")
+            ToolStripStatusLabel2.Text = "MPC-IP FW Ver " + MpcipVer
+            If MPCIP.get_dll_ver(MpcipVer, MpcipErr) < 1 Then Throw New Exception("get_dll_ver")
+            ToolStripStatusLabel3.Text = "MPCIP DLL Ver " + MpcipVer
 
             ' Locking the address and port after success keeps a second Connect from replacing the
             ' open stream.
