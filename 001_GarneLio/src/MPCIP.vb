@@ -1,5 +1,3 @@
-Imports System.Runtime.CompilerServices
-Imports System.Text
 Imports System.Threading
 Imports System.Net.Sockets
 Imports System.IO
