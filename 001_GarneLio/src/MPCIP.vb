@@ -270,7 +270,6 @@ Public Class MPCIP
                 MsgBox(assoc_check(Strm) & vbCrLf & err_str & " (Exception)" & vbCrLf & ex.Message)
             End If
             mpc_cmd = Exception_ret
-            res = mpc_cmd
         End Try
         res = mpc_cmd
         Thread.Sleep(Slp_Time)
@@ -303,7 +302,6 @@ Public Class MPCIP
                 MsgBox(assoc_check(Strm) & vbCrLf & err_str & " (Exception)" & vbCrLf & ex.Message)
             End If
             mpc_cmd1 = Exception_ret
-            res = mpc_cmd1
         End Try
         res = mpc_cmd1
         Thread.Sleep(Slp_Time)
@@ -406,7 +404,6 @@ Public Class MPCIP
                 MsgBox(assoc_check(Strm) & vbCrLf & err_str & " (Exception)" & vbCrLf & ex.Message)
             End If
             mbk_read = Exception_ret
-            res = mbk_read
         End Try
         res = mbk_read
         Thread.Sleep(Slp_Time)
@@ -437,7 +434,6 @@ Public Class MPCIP
                 MsgBox(assoc_check(Strm) & vbCrLf & err_str & " (Exception)" & vbCrLf & ex.Message)
             End If
             read_rio = Exception_ret
-            res = read_rio
         End Try
         res = read_rio
         Thread.Sleep(Slp_Time)
@@ -468,7 +464,6 @@ Public Class MPCIP
                 MsgBox(assoc_check(Strm) & vbCrLf & err_str & " (Exception)" & vbCrLf & ex.Message)
             End If
             read_mio = Exception_ret
-            res = read_mio
         End Try
         res = read_mio
         Thread.Sleep(Slp_Time)
